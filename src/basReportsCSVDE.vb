@@ -1,8 +1,8 @@
 Option Strict On
 Option Explicit On
-Imports basCommon.basComm
-Imports basCommon.basFile
-Imports basCommon.basAccessDB
+Imports galveNo.basComm
+Imports galveNo.basFile
+Imports galveNo.basAccessDB
 Module basReportsCSVDE
     ''' <summary>
     ''' One expected column of m_user. bolFind is set while scanning the existing table, and entries

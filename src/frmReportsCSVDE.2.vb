@@ -12,6 +12,16 @@ Partial Public Class frmReportsCSVDE
     Private Const mKEY_CODE_UTF8 As String = "UTF8"     ' UTF8をキー情報として保持.
 
     ''' <summary>
+    ''' 取込ファイルの各項目が何列目にあるか (SetDivToiNo が見出し行から決める)
+    ''' </summary>
+    Public Structure minfRecNo
+        Dim iNo00 As Integer, iNo01 As Integer, iNo04 As Integer, iNo05 As Integer, iNo12 As Integer, iNo54 As Integer
+        Dim iNo55 As Integer, iNo57 As Integer, iNo70 As Integer, iNo80 As Integer, iNo83 As Integer, iNo93 As Integer
+        Dim iNo116 As Integer, iNo117 As Integer, iNo151 As Integer, iNo152 As Integer, iNo154 As Integer, iNo155 As Integer
+        Dim iNo156 As Integer, iNo157 As Integer, iNo158 As Integer, iNo159 As Integer, iNo165 As Integer, iNo166 As Integer
+    End Structure
+
+    ''' <summary>
     ''' CSVDEファイルを取り込み
     ''' </summary>
     Private Function importCSVDEFileToFieldParser(ByVal strFile As String) As eGetSave

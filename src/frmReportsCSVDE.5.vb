@@ -1,6 +1,6 @@
-Imports MM = basReportsCSVDE
-Imports GE = basDirectory
-Imports EX = basExcel
+Imports MM = galveNo.basReportsCSVDE
+Imports GE = galveNo.basDirectory
+Imports EX = galveNo.basExcel
 Imports XL = Microsoft.Office.Interop.Excel
 
 Partial Public Class frmReportsCSVDE
@@ -463,6 +463,86 @@ Partial Public Class frmReportsCSVDE
         objProgressBar.Visible = False
 
         Return PutExcel2GroupUserInfo
+    End Function
+
+    ''' <summary>
+    ''' ユーザーロック状態を取得: 削除されていない m_user の各アカウントを net user で調べ, 六つの項目を書き込む.
+    ''' 見つからないアカウントの行はそのまま.
+    ''' </summary>
+    Private Function GetUserLock() As basComm.eRetCode
+
+        GetUserLock = eRetCode.failed
+        Dim strColumns() As String = {"アカウント有効", "アカウント期限", "パスワード有効期間", "パスワード変更可能", "最終ログオン日時", "コメント"}
+        Dim lstAccount As New List(Of String)
+        Dim objCmd As New OleDb.OleDbCommand
+        Dim objDR As OleDb.OleDbDataReader = Nothing
+        Dim objMatch As System.Text.RegularExpressions.Match = Nothing
+        Dim strOutput As String = ""
+        Dim strValue() As String = Nothing
+        Dim intIdx As Integer = 0
+        Dim lngGet As Long = 0
+        Dim strTxt As String = ""
+
+        Try
+            objCmd.Connection = pDBConn
+            objCmd.CommandText = "SELECT mu.AccountName FROM m_user AS mu WHERE mu.del_ymd Is Null ORDER BY mu.AccountName"
+            objDR = objCmd.ExecuteReader
+            While objDR.Read
+                lstAccount.Add(basComm.pIn2String(objDR.Item("AccountName")))
+            End While
+            objDR.Close()
+
+            CmdStop.Visible = True
+            CmdStop.Enabled = True
+            mbolStop = False
+            objProgressBar.Visible = True
+            objProgressBar.Minimum = 0
+            objProgressBar.Maximum = lstAccount.Count + 1
+            objProgressBar.Value = 0
+            pShowMessageLabel(Me, lblMessage, True, "ユーザーロック状態を取得中です...")
+
+            ' 値は ? の順 (六つの項目, AccountName) に渡す
+            objCmd.CommandText = "UPDATE m_user SET [" & String.Join("] = ?, [", strColumns) & "] = ? WHERE AccountName = ?"
+            For Each strAccount As String In lstAccount
+                If mbolStop Then Exit For
+                objProgressBar.Value += 1
+                lblMessageStatus.Text = "[" & strAccount & "]を処理中です..."
+                If GE.pGetNetUser(strAccount, strOutput) = eRetCode.ok Then
+                    ReDim strValue(strColumns.Length - 1)
+                    For Each strLine As String In strOutput.Split({vbCrLf, vbLf}, StringSplitOptions.None)
+                        ' 項目名は最初の二つ以上続く空白の前
+                        objMatch = System.Text.RegularExpressions.Regex.Match(strLine, "^(.*?) {2,}(.*)$")
+                        intIdx = Array.IndexOf(strColumns, objMatch.Groups(1).Value)
+                        If objMatch.Success AndAlso intIdx > -1 Then strValue(intIdx) = objMatch.Groups(2).Value.Trim
+                    Next
+                    objCmd.Parameters.Clear()
+                    For intIdx = 0 To strColumns.Length - 1
+                        objCmd.Parameters.AddWithValue("@" & strColumns(intIdx), If(strValue(intIdx) Is Nothing, CObj(DBNull.Value), strValue(intIdx)))
+                    Next
+                    objCmd.Parameters.AddWithValue("@AccountName", strAccount)
+                    objCmd.ExecuteNonQuery()
+                    lngGet += 1
+                End If
+                System.Windows.Forms.Application.DoEvents()
+            Next
+            GetUserLock = eRetCode.ok
+
+        Catch ex As Exception
+            strTxt = "GetUserLock.で処理エラーがありました."
+            strTxt &= vbCrLf & " " & ex.Message
+            strTxt &= vbCrLf & "のエラーがありました."
+            MessageBox.Show(Me, strTxt, "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        End Try
+
+        lblPrevGetPut.Text = lngGet.ToString("#,##0") & " "
+        lblMessageStatus.Text = ""
+        objProgressBar.Visible = False
+        CmdStop.Visible = False
+        If mbolStop Then
+            MessageBox.Show(Me, "ユーザーロック状態の取得を中止しました.", "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        End If
+        mbolStop = False
+
     End Function
 
 End Class

@@ -118,6 +118,28 @@ Partial Public Class frmReportsCSVDE
         ChkChar34.Enabled = False
 
     End Sub
+    ''' <summary>
+    ''' 画面で設定した項目と前回の結果を読む/保存する. 読むとき, 保存されていない項目は今の値のまま.
+    ''' </summary>
+    Private Sub GetSaveFormSetting(ByVal eMode As basComm.eGetSave)
+        Dim objTexts() As Control = {TxtFile, TxtFolderPut, TxtFileExcel, CmbCharCode, txtDelNum, lblPrevYmd, lblMinute, lblPrevGetPut}
+        Dim objChecks() As CheckBox = {ChkChar34, ChkFileYMD, ChkUser, ChkUserGroup, ChkGroup, ChkGroupUser, ChkComputer,
+                                       ChkDefaultGroup, ChkGourpUserPutDel, ChkOrientationVertical, ChkUserLock}
+        For Each objControl As Control In objTexts
+            If eMode = basComm.eGetSave.eSave Then
+                SaveSetting(basComm.pAPP_NAME, Me.Name, objControl.Name, objControl.Text)
+            Else
+                objControl.Text = GetSetting(basComm.pAPP_NAME, Me.Name, objControl.Name, objControl.Text)
+            End If
+        Next
+        For Each objCheck As CheckBox In objChecks
+            If eMode = basComm.eGetSave.eSave Then
+                SaveSetting(basComm.pAPP_NAME, Me.Name, objCheck.Name, CStr(objCheck.Checked))
+            Else
+                objCheck.Checked = CBool(GetSetting(basComm.pAPP_NAME, Me.Name, objCheck.Name, CStr(objCheck.Checked)))
+            End If
+        Next
+    End Sub
     Private Sub frmReportsCSVDE_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
         Dim L_MSG As String = ""
         '********************************************************************
@@ -203,7 +225,7 @@ Partial Public Class frmReportsCSVDE
     ''' <summary>
     ''' The button is disabled after the stop flag is set, so it cannot be pressed twice.
     ''' </summary>
-    Private Sub CmdStop_Click(sender As Object, e As EventArgs)
+    Private Sub CmdStop_Click(sender As Object, e As EventArgs) Handles CmdStop.Click
         mbolStop = True
         Application.DoEvents()
         CmdStop.Enabled = False
@@ -226,7 +248,7 @@ Partial Public Class frmReportsCSVDE
         End If
         TxtFile.Focus()
     End Sub
-    Private Sub CmdOpenFolderIn_Click(sender As Object, e As EventArgs)
+    Private Sub CmdOpenFolderIn_Click(sender As Object, e As EventArgs) Handles CmdOpenFolderIn.Click
         Dim L_STR_MSG As String = "未処理です."
         ' With no input path there is no folder to open.
         If TxtFile.Text.Length = 0 Then Exit Sub
@@ -239,7 +261,7 @@ Partial Public Class frmReportsCSVDE
         End If
         Call basFile.pOpenExploer(L_DIR)
     End Sub
-    Private Sub CmdRefPut_Click(sender As Object, e As EventArgs)
+    Private Sub CmdRefPut_Click(sender As Object, e As EventArgs) Handles CmdRefPut.Click
         Dim L_DEF As String = ""
         Dim L_DIR As String = ""
         If TxtFolderPut.Text.Length = 0 Then
@@ -253,17 +275,17 @@ Partial Public Class frmReportsCSVDE
         End If
         TxtFolderPut.Focus()
     End Sub
-    Private Sub CmdDeskTop_Click(sender As Object, e As EventArgs)
+    Private Sub CmdDeskTop_Click(sender As Object, e As EventArgs) Handles CmdDeskTop.Click
         TxtFolderPut.Text = basFile.pGetPath2DeskTop
         TxtFolderPut.Focus()
     End Sub
-    Private Sub CmdOpenMDB_Click(sender As Object, e As EventArgs)
+    Private Sub CmdOpenMDB_Click(sender As Object, e As EventArgs) Handles CmdOpenMDB.Click
         Dim L_STR As String
         L_STR = basReportsCSVDE.pGetMDBFileFull
         Call basFile.pOpenExploer(L_STR)
         Me.TxtFile.Focus()
     End Sub
-    Private Sub CmdOpenFolderPut_Click(sender As Object, e As EventArgs)
+    Private Sub CmdOpenFolderPut_Click(sender As Object, e As EventArgs) Handles CmdOpenFolderPut.Click
         Dim L_STR_MSG As String = "未処理です."
         ' With no output folder set, nothing is opened.
         If TxtFolderPut.Text.Length = 0 Then Exit Sub
@@ -274,7 +296,7 @@ Partial Public Class frmReportsCSVDE
         End If
         Call basFile.pOpenExploer(TxtFolderPut.Text)
     End Sub
-    Private Sub CmdExcel_Click(sender As Object, e As EventArgs)
+    Private Sub CmdExcel_Click(sender As Object, e As EventArgs) Handles CmdExcel.Click
         Dim L_STR_MSG As String = "未処理です."
         ' CmdStart clears this label before every import, so an empty label is the only check that
         ' an import has run before any export.
@@ -325,7 +347,7 @@ Partial Public Class frmReportsCSVDE
         TxtFile.Focus()
     End Sub
 
-    Private Sub CmdCheckAll_Click(sender As Object, e As EventArgs)
+    Private Sub CmdCheckAll_Click(sender As Object, e As EventArgs) Handles CmdCheckAll.Click
 
         ChkUser.Checked = True
         ChkUserGroup.Checked = True
@@ -334,10 +356,10 @@ Partial Public Class frmReportsCSVDE
         ChkComputer.Checked = True
 
     End Sub
-    Private Sub CmdEditDefaultGroup_Click(sender As Object, e As EventArgs)
+    Private Sub CmdEditDefaultGroup_Click(sender As Object, e As EventArgs) Handles CmdEditDefaultGroup.Click
         Call ChkFileDefaultGroup(True)
     End Sub
-    Private Sub ChkOrientation_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub ChkOrientation_CheckedChanged(sender As Object, e As EventArgs) Handles ChkOrientationVertical.CheckedChanged
         If ChkOrientationVertical.Checked = True Then
             ' This handler only changes the caption; it does not change mOrientation.
             ChkOrientationVertical.Text = "Excel 用紙方向 : 縦"
@@ -349,7 +371,7 @@ Partial Public Class frmReportsCSVDE
     Private Sub TxtFile_DragDrop(sender As Object, e As System.Windows.Forms.DragEventArgs) Handles TxtFile.DragDrop
         ' FileDrop data is an array of full paths, one for each dropped item.
         Dim L_DDA() As String = DirectCast(e.Data.GetData("FileDrop"), String())
-        Dim L_fas As FileAttributes = System.IO.File.GetAttributes("C:\")
+        Dim L_fas As FileAttributes = FileAttributes.Normal
 
         Dim L_MSG As String = "フォルダは追加できません."
         Dim L_OK As Integer = 0
@@ -380,9 +402,9 @@ Partial Public Class frmReportsCSVDE
         If e.Data.GetDataPresent("FileDrop") = False Then Exit Sub
         e.Effect = DragDropEffects.Copy
     End Sub
-    Private Sub TxtFolderPut_DragDrop(sender As Object, e As System.Windows.Forms.DragEventArgs)
+    Private Sub TxtFolderPut_DragDrop(sender As Object, e As System.Windows.Forms.DragEventArgs) Handles TxtFolderPut.DragDrop
         Dim L_DDA() As String = DirectCast(e.Data.GetData("FileDrop"), String())
-        Dim L_fas As FileAttributes = System.IO.File.GetAttributes("C:\")
+        Dim L_fas As FileAttributes = FileAttributes.Normal
 
         Dim L_MSG As String = "ファイルは追加できません."
         Dim L_OK As Integer = 0
@@ -412,7 +434,7 @@ Partial Public Class frmReportsCSVDE
         End If
         Application.DoEvents()
     End Sub
-    Private Sub TxtFolderPut_DragEnter(sender As Object, e As System.Windows.Forms.DragEventArgs)
+    Private Sub TxtFolderPut_DragEnter(sender As Object, e As System.Windows.Forms.DragEventArgs) Handles TxtFolderPut.DragEnter
         ' Without FileDrop data the effect stays None, so no drop happens.
         If e.Data.GetDataPresent("FileDrop") = False Then Exit Sub
         e.Effect = DragDropEffects.Copy
