@@ -119,6 +119,16 @@ Friend Class UiDriver
         galveNo.basReportsCSVDE.pDBConn?.Close()
     End Sub
 
+    ''' <summary>The paths handed to the opener (stubs/xdg-open), waiting a little for it to write them.</summary>
+    Public Shared Function Opened() As String()
+        For intTry As Integer = 1 To 100
+            If IO.File.Exists(OpenLog) Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Threading.Thread.Sleep(200)
+        Return If(IO.File.Exists(OpenLog), IO.File.ReadAllLines(OpenLog), {})
+    End Function
+
     ' ---- the database, read and written beside the program ----
 
     Public Shared Sub Execute(ByVal strSql As String)
