@@ -61,8 +61,9 @@ Friend Class UiDriver
                 End Try
             End Sub)
         objThread.SetApartmentState(Threading.ApartmentState.STA)
+        objThread.IsBackground = True
         objThread.Start()
-        objThread.Join()
+        If Not objThread.Join(TimeSpan.FromMinutes(3)) Then Throw New TimeoutException("The form did not finish: a dialog was left open.")
         If objError IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(objError).Throw()
     End Sub
 
