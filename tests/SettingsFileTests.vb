@@ -138,6 +138,7 @@ Public Class SettingsFileTests
                 IO.File.WriteAllText(strList, "My Group")
                 d.Click(d.Form.CmdEditDefaultGroup)
                 Assert.Equal("My Group", IO.File.ReadAllText(strList))
+                Assert.Equal({strList, strList}, UiDriver.Opened(2))
             End Sub)
     End Sub
 

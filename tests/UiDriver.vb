@@ -121,9 +121,9 @@ Friend Class UiDriver
     End Sub
 
     ''' <summary>The paths handed to the opener (stubs/xdg-open), waiting a little for it to write them.</summary>
-    Public Shared Function Opened() As String()
+    Public Shared Function Opened(Optional ByVal intCount As Integer = 1) As String()
         For intTry As Integer = 1 To 100
-            If IO.File.Exists(OpenLog) Then Exit For
+            If IO.File.Exists(OpenLog) AndAlso IO.File.ReadAllLines(OpenLog).Length >= intCount Then Exit For
             Threading.Thread.Sleep(100)
         Next
         Threading.Thread.Sleep(200)
