@@ -84,6 +84,10 @@ Public Class ExcelTests
                     Assert.Equal("-", objUser.Cells(3, 2).Text)
                     Assert.Equal(eOrientation.Landscape, objUser.PrinterSettings.Orientation)
                     Assert.Contains("topLeftCell=""D2""", objUser.WorksheetXml.OuterXml) ' frozen at D2
+                    Assert.Equal("FFCCFFCC", objUser.Cells(1, 5).Style.Fill.BackgroundColor.Rgb)
+                    Assert.Equal(Style.ExcelHorizontalAlignment.Center, objUser.Cells(1, 5).Style.HorizontalAlignment)
+                    Assert.Equal(Style.ExcelBorderStyle.Thin, objUser.Cells(5, 17).Style.Border.Bottom.Style)
+                    Assert.True(objUser.Cells(3, 16).Style.WrapText)
 
                     Dim objComputer = objPkg.Workbook.Worksheets("⑤コンピュータ情報")
                     ' PC01 recent, PC02 no logon, PC03 60 days, PCGONE deleted

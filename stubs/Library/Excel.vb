@@ -209,15 +209,13 @@ Namespace Microsoft.Office.Interop.Excel
             Return objSh.objWs.Cells(intRow1, intCol1, intR2, intC2)
         End Function
 
-        ' Item(row, col) is relative to the range; Item(i) of Columns is the i-th column, otherwise the
-        ' i-th cell row by row; Item("P:P") is that address.
+        ' Item(row, col) is relative to the range; Item(i) of Columns is the i-th column; Item("P:P") is
+        ' that address.
         Default Public ReadOnly Property Item(ByVal RowIndex As Object, Optional ByVal ColumnIndex As Object = Nothing) As Range
             Get
                 If TypeOf RowIndex Is String Then Return objSh.Range(RowIndex)
                 Dim intIdx As Integer = CInt(RowIndex) - 1
-                Dim intWidth As Integer = intCol2 - intCol1 + 1
                 If bolCols Then Return New Range(objSh, 1, intCol1 + intIdx, ExcelPackage.MaxRows, intCol1 + intIdx, True)
-                If ColumnIndex Is Nothing Then Return Item(intIdx \ intWidth + 1, intIdx Mod intWidth + 1)
                 Dim intCol As Integer = intCol1 + CInt(ColumnIndex) - 1
                 Return New Range(objSh, intRow1 + intIdx, intCol, intRow1 + intIdx, intCol)
             End Get
@@ -330,7 +328,6 @@ Namespace Microsoft.Office.Interop.Excel
     Public Class Borders
         Friend objR As Range
         Private intLineStyle As Integer = -4142    ' xlNone
-        Private intWeight As Integer = 2           ' xlThin
 
         Public WriteOnly Property LineStyle As Object
             Set(ByVal objValue As Object)
@@ -339,17 +336,13 @@ Namespace Microsoft.Office.Interop.Excel
             End Set
         End Property
 
-        Public WriteOnly Property Weight As Object
-            Set(ByVal objValue As Object)
-                intWeight = CInt(objValue)
-                Draw()
-            End Set
-        End Property
+        ' Held only: every line is drawn thin.
+        Public Property Weight As Object = 2
 
-        ' Only xlContinuous (1) draws: xlMedium (-4138) medium, xlThick (4) thick, otherwise thin.
+        ' Only xlContinuous (1) draws.
         Private Sub Draw()
             Dim enmStyle As ExcelBorderStyle = ExcelBorderStyle.None
-            If intLineStyle = 1 Then enmStyle = If(intWeight = -4138, ExcelBorderStyle.Medium, If(intWeight = 4, ExcelBorderStyle.Thick, ExcelBorderStyle.Thin))
+            If intLineStyle = 1 Then enmStyle = ExcelBorderStyle.Thin
             With objR.XR().Style.Border
                 .Top.Style = enmStyle : .Bottom.Style = enmStyle : .Left.Style = enmStyle : .Right.Style = enmStyle
             End With
@@ -363,7 +356,7 @@ Namespace Microsoft.Office.Interop.Excel
         Public WriteOnly Property FreezePanes As Boolean
             Set(ByVal bolValue As Boolean)
                 Dim objSh As Worksheet = objApp.ActiveWorkbook.objActSheet
-                If bolValue Then objSh.objWs.View.FreezePanes(objSh.intActRow, objSh.intActCol) Else objSh.objWs.View.UnFreezePanes()
+                If bolValue Then objSh.objWs.View.FreezePanes(objSh.intActRow, objSh.intActCol)
             End Set
         End Property
     End Class
