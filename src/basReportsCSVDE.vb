@@ -71,6 +71,7 @@ Module basReportsCSVDE
             objConn.Open(strConn)
             objCat.ActiveConnection = objConn
             pRetVal = AppendField2muser(objCat)
+            pChkTableField = pRetVal
             objCat = Nothing
             objConn.Close()
         Catch ex As Exception
@@ -134,6 +135,7 @@ Module basReportsCSVDE
                     End If
                 Next
             End If
+            AppendField2muser = eRetCode.ok
         Catch ex As Exception
             strMsg = "エラーがありました." & ex.Message
             MsgBox(strMsg)

@@ -64,6 +64,7 @@ Partial Public Class frmReportsCSVDE
         Dim bolWorste As Boolean = False
         Dim strNothing As String = ""
         Dim imfNo As New minfRecNo
+        Dim foo As Microsoft.VisualBasic.FileIO.TextFieldParser = Nothing
 
         CmdStop.Visible = True
         CmdStop.Enabled = True
@@ -83,9 +84,10 @@ Partial Public Class frmReportsCSVDE
         Try
             Cursor.Current = Cursors.WaitCursor
 
-            Dim foo As New Microsoft.VisualBasic.FileIO.TextFieldParser(strFile)
+            Dim objEncoding As Encoding = If(strKey = mKEY_CODE_UTF8, Encoding.UTF8, Encoding.GetEncoding(strKey))
+            foo = New Microsoft.VisualBasic.FileIO.TextFieldParser(strFile, objEncoding)
 
-            Dim r As New System.IO.StreamReader(strFile, Encoding.GetEncoding("Shift-JIS"))
+            Dim r As New System.IO.StreamReader(strFile, objEncoding)
             '(1) foo.TextFieldType
             'TextFieldType.Delimitedを指定すると区切り文字で区切られたファイルを読み込めます。
             'TextFieldType.FixedWidthを指定すると区切り文字なしで列の幅が固定されたファイルを読み込みます。
@@ -119,11 +121,11 @@ Partial Public Class frmReportsCSVDE
             Loop Until strLine Is Nothing
             r.Close()
 
-            If strAll.Length = 0 Then
-
+            If strAll Is Nothing Then
+                Exit Try
             Else
                 ' テーブルの初期化.
-                Call DeleteTables(strToday)
+                If DeleteTables(strToday) = eRetCode.failed Then Exit Try
 
                 myCommand.Connection = pDBConn
 
@@ -162,6 +164,7 @@ Partial Public Class frmReportsCSVDE
                                 Exit While
                             End If
                             bolWorste = True
+                            Continue While
                         Else
                         End If
 
@@ -240,14 +243,14 @@ Partial Public Class frmReportsCSVDE
                         strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo117).Trim + "'"
                         '16 151
                         strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo151).Trim + "'"
-                        '17 152
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo152).Trim + "'"
-                        '18 154
+                        '17 154
                         strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo154).Trim + "'"
-                        '19 155
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo155).Trim + "'"
-                        '20 156
+                        '18 156
                         strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo156).Trim + "'"
+                        '19 157
+                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo157).Trim + "'"
+                        '20 158
+                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo158).Trim + "'"
                         '21 159
                         strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo159).Trim + "'"
                         '22 165
@@ -262,7 +265,7 @@ Partial Public Class frmReportsCSVDE
 
                         '基本的はデータを取り込む
                         lngLastNTime = CLng(pIn2Number(arrDiv(imfNo.iNo80).Trim))
-                        intSDate = CInt((lngLastNTime / 864000000000))
+                        intSDate = CInt((lngLastNTime \ 864000000000))
                         datLastLogontimestamp = DateAdd(DateInterval.Day, intSDate, datBase)
 
                         If (arrDiv(imfNo.iNo01).Trim.ToLower = "user") Then
@@ -311,6 +314,7 @@ Partial Public Class frmReportsCSVDE
             MessageBox.Show(Me, strSql, _
                             "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
+            If foo IsNot Nothing Then foo.Close()
             objProgressBar.Visible = False
             objProgressBar.Value = 0
             Cursor.Current = Cursors.Default
@@ -651,8 +655,8 @@ Partial Public Class frmReportsCSVDE
                 strSql = strSql + " ,'" + strDiv(infNo.iNo154).Trim + "'"
                 strSql = strSql + " ,'" + strUserDN + "'"
                 strSql = strSql + " ,'" + strDiv(infNo.iNo158).Trim + "'"
-                strSql = strSql + " ,'" + strDiv(infNo.iNo159).Trim + "'"
                 strSql = strSql + " ,'" + strDomain + "'"
+                strSql = strSql + " ,'" + strDiv(infNo.iNo166).Trim + "'"
                 strSql = strSql + " ,'" + strDepartment + "'"
                 strSql = strSql + " ,'" + strName + "'"
                 strSql = strSql + " ) "

@@ -455,6 +455,7 @@ Partial Public Class frmReportsCSVDE
         Catch ex As Exception
         Finally
 
+            If objReader IsNot Nothing Then objReader.Close()
             objCmd.Dispose()
             objCmd = Nothing
 
@@ -675,8 +676,10 @@ Partial Public Class frmReportsCSVDE
 
         End If
 
-        ' Excel is quit after success and after an error alike, but only when it was created.
+        ' Excel is quit after success and after an error alike, but only when it was created. The
+        ' book is closed without saving first, so no save prompt stops Quit.
         If bolInitEX Then
+            If objwkBook IsNot Nothing Then objwkBook.Close(False)
             objExcel.DisplayAlerts = True
             objExcel.ScreenUpdating = True
             objExcel.Visible = False

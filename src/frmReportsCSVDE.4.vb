@@ -339,6 +339,7 @@ Partial Public Class frmReportsCSVDE
                     .PrintTitleColumns = ""
                 End With
             End If
+            PutExcel2UserInfo = eRetCode.ok
 
         Catch ex As Exception
             strMSG = "PutExcel2UserInfo.で処理エラーがありました."
@@ -349,6 +350,8 @@ Partial Public Class frmReportsCSVDE
                             "確認",
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Exclamation)
+        Finally
+            If objDR IsNot Nothing Then objDR.Close()
         End Try
 
     End Function
@@ -551,6 +554,7 @@ Partial Public Class frmReportsCSVDE
                 End With
 
             End If
+            PutExcel2UserGroupInfo = eRetCode.ok
 
         Catch ex As Exception
             strMSG = "PutExcel2UserGroupInfo.で処理エラーがありました."
@@ -561,6 +565,8 @@ Partial Public Class frmReportsCSVDE
                             "確認",
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Exclamation)
+        Finally
+            If objDR IsNot Nothing Then objDR.Close()
         End Try
 
         ' Outside the Try, so the bar is also hidden after an error.

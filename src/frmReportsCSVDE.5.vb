@@ -16,7 +16,7 @@ Partial Public Class frmReportsCSVDE
                                 , ByVal objWk As XL.Workbook _
                                 , ByVal objSh As XL.Worksheet) As basComm.eRetCode
 
-        ' Stays failed if anything in the Try throws.
+        ' Stays failed if anything in the Try throws; ok once the sheet is written.
         PutExcel2GroupInfo = eRetCode.failed
         Dim strSQL As String = ""
 
@@ -191,6 +191,7 @@ Partial Public Class frmReportsCSVDE
 
 
             End If
+            PutExcel2GroupInfo = eRetCode.ok
 
         Catch ex As Exception
             strTxt = "PutExcel2GroupInfo.で処理エラーがありました."
@@ -202,6 +203,8 @@ Partial Public Class frmReportsCSVDE
                 , "確認" _
                 , System.Windows.Forms.MessageBoxButtons.OK _
                 , MessageBoxIcon.Exclamation)
+        Finally
+            If objDR IsNot Nothing Then objDR.Close()
         End Try
 
         ' Runs after both success and the error message, so the bar is always hidden.
@@ -447,6 +450,7 @@ Partial Public Class frmReportsCSVDE
 
 
             End If
+            PutExcel2GroupUserInfo = eRetCode.ok
 
         Catch ex As Exception
             strTxt = "PutExcel2GroupUserInfo.で処理エラーがありました."
@@ -458,6 +462,8 @@ Partial Public Class frmReportsCSVDE
                 , "確認" _
                 , System.Windows.Forms.MessageBoxButtons.OK _
                 , MessageBoxIcon.Exclamation)
+        Finally
+            If objDR IsNot Nothing Then objDR.Close()
         End Try
 
         objProgressBar.Visible = False

@@ -191,11 +191,14 @@ Partial Public Class frmReportsCSVDE
                     .PrintTitleColumns = ""
                 End With
             End If
+            bolRet = eRetCode.ok
         Catch ex As Exception
             strMessage = "PutExcel2ComputerInfo.で処理エラーがありました."
             strMessage &= vbCrLf & " " & ex.Message
             strMessage &= vbCrLf & "のエラーがありました."
             MessageBox.Show(Me, strMessage, "確認", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        Finally
+            If objRd IsNot Nothing Then objRd.Close()
         End Try
         objProgressBar.Visible = False
 

@@ -41,8 +41,14 @@ Public Class StartImportTests
     <Fact>
     Public Sub ImportMergesFilesAndTracksDeletions()
         UiDriver.Reset()
+        ' u1's attributes after member carry their own names; its department holds a domain before ":"
+        Dim strU1 As String() = User("u1", "山田 太郎", 3, "営業", "経理")
+        For intCol As Integer = 14 To 23
+            strU1(intCol) = Csvde.Columns(intCol) & "1"
+        Next
+        strU1(19) = "本社:営業部"
         Dim strFirst = Csvde.Write("first.csv", False,
-            User("u1", "山田 太郎", 3, "営業", "経理"), User("u2", "鈴木", 10, "営業"), User("u3", "佐藤", -1),
+            strU1, User("u2", "鈴木", 10, "営業"), User("u3", "佐藤", -1),
             Group("営業", "Sales, Tokyo", "X’00"), Group("経理", "Accounts", ""),
             Computer("PC01", 2), Computer("PC02", 50))
         Dim strSecond = Csvde.Write("second.tsv", True,
@@ -58,6 +64,12 @@ Public Class StartImportTests
                 Assert.Equal({"u1|山田 太郎|山田太郎|Sales", "u2|鈴木|鈴木|Sales", "u3|佐藤|佐藤|Sales"},
                              UiDriver.Rows("SELECT AccountName, displayName, displayNamesp, OU FROM m_user ORDER BY AccountName").Select(Function(r) String.Join("|", r)))
                 Assert.Equal(Format(Today.AddDays(-3), "yyyy/MM/dd"), UiDriver.Rows("SELECT lastLogonymd FROM m_user WHERE AccountName = 'u1'")(0)(0))
+                ' the header row only names the columns, and each attribute lands in its own column
+                Assert.Equal(7, UiDriver.Rows("SELECT * FROM TEMP_CSVDE").Count)
+                Assert.Equal("title1|givenName1|本社:営業部|company1|mDBOverQuotaLimit1|extensionAttribute11", String.Join("|",
+                    UiDriver.Rows("SELECT title, givenName, department, company, mDBOverQuotaLimit, extensionAttribute1 FROM TEMP_CSVDE WHERE sAMAccountName = 'u1'")(0)))
+                Assert.Equal("title1|本社:営業部|company1|本社|extensionAttribute11", String.Join("|",
+                    UiDriver.Rows("SELECT title, department, company, userPrincipalName, extensionAttribute1 FROM m_user WHERE AccountName = 'u1'")(0)))
                 Assert.Equal({"u1|営業", "u1|経理", "u2|営業", "u3|なし"},
                              UiDriver.Rows("SELECT AccountName, groupName FROM m_usergroup ORDER BY AccountName, groupName").Select(Function(r) String.Join("|", r)))
                 Assert.Equal({"営業|Sales, Tokyo|X’00", "経理|Accounts|"},
@@ -77,8 +89,11 @@ Public Class StartImportTests
                 Assert.Equal({"営業|", "経理|deleted"}, UiDriver.Rows("SELECT groupName, IIF(del_ymd Is Null, '', 'deleted') FROM m_group ORDER BY groupName").Select(Function(r) String.Join("|", r)))
                 Assert.Equal({"PC01|", "PC02|deleted"}, UiDriver.Rows("SELECT computerName, IIF(del_ymd Is Null, '', 'deleted') FROM m_computer ORDER BY computerName").Select(Function(r) String.Join("|", r)))
 
+                ' a UTF-8 file read as UTF8
+                IO.File.WriteAllText(strThird, IO.File.ReadAllText(strThird, Text.Encoding.GetEncoding("Shift_JIS")))
+                d.Form.CmbCharCode.Text = "UTF8"
                 Import(d, strThird)
-                Assert.Equal({"u1|", "u2|", "u3|"}, UiDriver.Rows("SELECT AccountName, IIF(del_ymd Is Null, '', 'deleted') FROM m_user ORDER BY AccountName").Select(Function(r) String.Join("|", r)))
+                Assert.Equal({"u1|山田 花子|", "u2|鈴木|", "u3|佐藤|"}, UiDriver.Rows("SELECT AccountName, displayName, IIF(del_ymd Is Null, '', 'deleted') FROM m_user ORDER BY AccountName").Select(Function(r) String.Join("|", r)))
                 Assert.All(d.Messages, Sub(m) Assert.Contains("Excel出力しますか", m))
             End Sub)
     End Sub

@@ -186,14 +186,14 @@ Friend Module Csvde
                 strLogon, strInfo, strName & "@example.local", strMemberOf, "", "", "", "", "", "", "", "", "", "", ""}
     End Function
 
-    ''' <summary>Writes a file in the work folder, comma-separated with quotes or tab-separated.</summary>
+    ''' <summary>Writes a file in the work folder, comma-separated with quotes or tab-separated, in Shift-JIS as csvde writes it.</summary>
     Public Function Write(ByVal strFileName As String, ByVal bolTab As Boolean, ByVal ParamArray objRows()() As String) As String
         Dim strPath As String = IO.Path.Combine(UiDriver.WorkDir, strFileName)
         Dim lstLines As New List(Of String) From {String.Join(If(bolTab, vbTab, ","), Columns)}
         For Each strRow As String() In objRows
             lstLines.Add(If(bolTab, String.Join(vbTab, strRow), """" & String.Join(""",""", strRow) & """"))
         Next
-        IO.File.WriteAllLines(strPath, lstLines)
+        IO.File.WriteAllLines(strPath, lstLines, Text.Encoding.GetEncoding("Shift_JIS"))
         Return strPath
     End Function
 End Module

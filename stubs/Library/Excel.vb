@@ -94,6 +94,12 @@ Namespace Microsoft.Office.Interop.Excel
             objActSheet.objWs.View.TabSelectedMulti = True
             objPkg.SaveAs(New FileInfo(strFileName))
         End Sub
+
+        ' The program closes a book only without saving (SaveChanges False): what was not saved is dropped.
+        Public Sub Close(ByVal SaveChanges As Boolean)
+            objPkg.Dispose()
+            If objApp.ActiveWorkbook Is Me Then objApp.ActiveWorkbook = Nothing
+        End Sub
     End Class
 
     Public Class Sheets
