@@ -15,16 +15,16 @@ Partial Public Class frmReportsCSVDE
     ''' 取込ファイルの各項目が何列目にあるか (SetDivToiNo が見出し行から決める)
     ''' </summary>
     Public Structure minfRecNo
-        Dim iNo00 As Integer, iNo01 As Integer, iNo04 As Integer, iNo05 As Integer, iNo12 As Integer, iNo54 As Integer
-        Dim iNo55 As Integer, iNo57 As Integer, iNo70 As Integer, iNo80 As Integer, iNo83 As Integer, iNo93 As Integer
-        Dim iNo116 As Integer, iNo117 As Integer, iNo151 As Integer, iNo152 As Integer, iNo154 As Integer, iNo155 As Integer
-        Dim iNo156 As Integer, iNo157 As Integer, iNo158 As Integer, iNo159 As Integer, iNo165 As Integer, iNo166 As Integer
+        Dim iNoDN As Integer, iNoObjectClass As Integer, iNoWhenCreated As Integer, iNoWhenChanged As Integer, iNoName As Integer, iNoCN As Integer
+        Dim iNoDescription As Integer, iNoDisplayName As Integer, iNoSAMAccountName As Integer, iNoLastLogonTimestamp As Integer, iNoInfo As Integer, iNoMail As Integer
+        Dim iNoMemberOf As Integer, iNoMember As Integer, iNoUserParameters As Integer, iNoMsNPAllowDialin As Integer, iNoTitle As Integer, iNoUserCertificate As Integer
+        Dim iNoGivenName As Integer, iNoDepartment As Integer, iNoCompany As Integer, iNoMDBStorageQuota As Integer, iNoMDBOverQuotaLimit As Integer, iNoExtensionAttribute1 As Integer
     End Structure
 
     ''' <summary>
     ''' CSVDEファイルを取り込み
     ''' </summary>
-    Private Function importCSVDEFileToFieldParser(ByVal strFile As String) As eGetSave
+    Private Function importCSVDEFileToFieldParser(ByVal strFile As String) As eRetCode
         '戻り値を-1(エラー)で初期化
         importCSVDEFileToFieldParser = basComm.eRetCode.failed
 
@@ -36,10 +36,6 @@ Partial Public Class frmReportsCSVDE
         Dim strOu As String = ""
         '区切り文字群
         Dim arrDiv As String() = Nothing
-        Dim arrDiv2 As String() = Nothing
-        Dim arrDiv3 As String() = Nothing
-        Dim arrDiv4 As String() = Nothing
-        Dim intidxDiv4 As Integer = -1
 
         Dim lngNTime As Long = 0
         Dim lngLastNTime As Long = 0
@@ -47,24 +43,23 @@ Partial Public Class frmReportsCSVDE
         Dim datLastLogontimestamp As DateTime = Now()
         Dim datBase As DateTime = CDate("1601/1/1")
         Dim strToday As String = Format(Now, "yyyyMMdd")
-        Dim strEnclose As String = ""
+        Dim strDelimiter As String = ""
         '指定ファイルの全ての行を読み込みます。
         '行は配列の要素で戻ります。
         Dim strAll() As String = Nothing
         Dim intIdx As Integer = -1
 
         Dim strKey As String = "Shift_JIS"
-        Dim strSql As String = ""
-        Dim strFieldSql As String = ""
+        Dim strMsg As String = ""
+        Dim strWork As String = ""
 
         Dim myCommand As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand
-        Dim mydr As System.Data.OleDb.OleDbDataReader = Nothing
 
-        Dim bolStartLine As Boolean = False
-        Dim bolWorste As Boolean = False
-        Dim strNothing As String = ""
-        Dim imfNo As New minfRecNo
-        Dim foo As Microsoft.VisualBasic.FileIO.TextFieldParser = Nothing
+        Dim bolError As Boolean = False
+        Dim bolHeaderRead As Boolean = False
+        Dim strSql As String = ""
+        Dim infNo As New minfRecNo
+        Dim objParser As Microsoft.VisualBasic.FileIO.TextFieldParser = Nothing
 
         CmdStop.Visible = True
         CmdStop.Enabled = True
@@ -85,19 +80,19 @@ Partial Public Class frmReportsCSVDE
             Cursor.Current = Cursors.WaitCursor
 
             Dim objEncoding As Encoding = If(strKey = mKEY_CODE_UTF8, Encoding.UTF8, Encoding.GetEncoding(strKey))
-            foo = New Microsoft.VisualBasic.FileIO.TextFieldParser(strFile, objEncoding)
+            objParser = New Microsoft.VisualBasic.FileIO.TextFieldParser(strFile, objEncoding)
 
-            Dim r As New System.IO.StreamReader(strFile, objEncoding)
-            '(1) foo.TextFieldType
+            Dim sr As New System.IO.StreamReader(strFile, objEncoding)
+            '(1) objParser.TextFieldType
             'TextFieldType.Delimitedを指定すると区切り文字で区切られたファイルを読み込めます。
             'TextFieldType.FixedWidthを指定すると区切り文字なしで列の幅が固定されたファイルを読み込みます。
-            '(2) foo.Delimiters
+            '(2) objParser.Delimiters
             '区切り文字を指定するには TextFieldParser.Delimiters プロパティをセットします。
 
             '先頭行から空白行までドキュメントと判断してスルー（メモリ節約）
             '文字区切りに設定している文字が見つかれば、文字区切りと判断
             Do
-                strLine = r.ReadLine()  '1行読み込み
+                strLine = sr.ReadLine()  '1行読み込み
                 If strLine = "" Then
                 Else
                     intIdx = intIdx + 1
@@ -107,11 +102,11 @@ Partial Public Class frmReportsCSVDE
                         Exit Do
                     Else
                         If intIdx = 1 Then
-                            If strEnclose.Length = 0 Then
+                            If strDelimiter.Length = 0 Then
                                 If strLine.IndexOf(vbTab) > -1 Then
-                                    strEnclose = vbTab
+                                    strDelimiter = vbTab
                                 Else
-                                    strEnclose = ","
+                                    strDelimiter = ","
                                 End If
                             Else
                             End If
@@ -119,7 +114,7 @@ Partial Public Class frmReportsCSVDE
                     End If
                 End If
             Loop Until strLine Is Nothing
-            r.Close()
+            sr.Close()
 
             If strAll Is Nothing Then
                 Exit Try
@@ -129,19 +124,19 @@ Partial Public Class frmReportsCSVDE
 
                 myCommand.Connection = pDBConn
 
-                foo.TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited
-                foo.SetDelimiters(strEnclose)
+                objParser.TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited
+                objParser.SetDelimiters(strDelimiter)
 
                 '値の両端にあるダブルクォーテーションを読み込まない
-                foo.HasFieldsEnclosedInQuotes = ChkChar34.Checked
+                objParser.HasFieldsEnclosedInQuotes = ChkChar34.Checked
                 'フィールドの前後にあるスペースを削除しない
-                foo.TrimWhiteSpace = False
+                objParser.TrimWhiteSpace = False
 
                 objProgressBar.Maximum = strAll.Length + 1
                 objProgressBar.Minimum = 0
                 objProgressBar.Value = 0
 
-                While Not foo.EndOfData
+                While Not objParser.EndOfData
                     If mbolStop Then
                         Exit While
                     Else
@@ -150,20 +145,20 @@ Partial Public Class frmReportsCSVDE
                         End If
                         objProgressBar.Value = lngNTime
 
-                        arrDiv = foo.ReadFields()   '1行の内で、区切り文字で区切ったフィールド値を配列で取得
+                        arrDiv = objParser.ReadFields()   '1行の内で、区切り文字で区切ったフィールド値を配列で取得
                         'フィールド毎のデータをすべて取り込む
-                        If bolWorste = False Then
-                            strFieldSql = "項目取得先の番号決定"
-                            pRetVal = SetDivToiNo(arrDiv, imfNo)
+                        If bolHeaderRead = False Then
+                            strWork = "項目取得先の番号決定"
+                            pRetVal = SetDivToiNo(arrDiv, infNo)
                             If pRetVal = eRetCode.failed Then
-                                strSql = "解析処理でエラーがありました."
-                                strSql = strSql + vbCrLf + "取込ファイルの形式が正しくありません."
-                                MessageBox.Show(Me, strSql, _
+                                strMsg = "解析処理でエラーがありました."
+                                strMsg = strMsg + vbCrLf + "取込ファイルの形式が正しくありません."
+                                MessageBox.Show(Me, strMsg, _
                                             "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                                bolStartLine = True
+                                bolError = True
                                 Exit While
                             End If
-                            bolWorste = True
+                            bolHeaderRead = True
                             Continue While
                         Else
                         End If
@@ -172,117 +167,117 @@ Partial Public Class frmReportsCSVDE
                             arrDiv(intCol) = arrDiv(intCol).Replace("'", "’")
                         Next
                         'ou=xxxxxx の format なのでxxxxxの箇所についての処理
-                        If arrDiv(imfNo.iNo00).IndexOf("OU=") = -1 Then
+                        If arrDiv(infNo.iNoDN).IndexOf("OU=") = -1 Then
                             strOu = ""
                         Else
-                            intstrPos = arrDiv(imfNo.iNo00).IndexOf("OU=")
-                            intstrNextPos = arrDiv(imfNo.iNo00).IndexOf(",", intstrPos + 1)
+                            intstrPos = arrDiv(infNo.iNoDN).IndexOf("OU=")
+                            intstrNextPos = arrDiv(infNo.iNoDN).IndexOf(",", intstrPos + 1)
                             If (intstrNextPos - intstrPos - 3) > 0 Then
-                                strOu = arrDiv(imfNo.iNo00).Substring(intstrPos + 3, intstrNextPos - intstrPos - 3)
+                                strOu = arrDiv(infNo.iNoDN).Substring(intstrPos + 3, intstrNextPos - intstrPos - 3)
                             Else
                                 strOu = ""
                             End If
                         End If
-                        strNothing = " InSert Into TEMP_CSVDE ( "
-                        strNothing = strNothing + " ymd"                    '1
-                        strNothing = strNothing + " ,DN"                    '1
-                        strNothing = strNothing + " ,objectClass"           '1
-                        strNothing = strNothing + " ,whenCreated"           '6
-                        strNothing = strNothing + " ,whenChanged"           '7
-                        strNothing = strNothing + " ,name"                  '13
-                        strNothing = strNothing + " ,cn"                    '55
-                        strNothing = strNothing + " ,description"           '56
-                        strNothing = strNothing + " ,displayName"           '58
-                        strNothing = strNothing + " ,sAMAccountName"        '71
-                        strNothing = strNothing + " ,lastLogonTimestamp"    '81
-                        strNothing = strNothing + " ,ou"                    '84
-                        strNothing = strNothing + " ,info"                  '94
-                        strNothing = strNothing + " ,mail"                  '117
-                        strNothing = strNothing + " ,memberOf"              '118
-                        strNothing = strNothing + " ,member"                '152
-                        strNothing = strNothing + " ,sn"                    '153
-                        strNothing = strNothing + " ,title"                 '155
-                        strNothing = strNothing + " ,givenName"             '156
-                        strNothing = strNothing + " ,department"            '157
-                        strNothing = strNothing + " ,company"               '160
-                        strNothing = strNothing + " ,userPrincipalName"             '160
-                        strNothing = strNothing + " ,mDBOverQuotaLimit"     '166
-                        strNothing = strNothing + " ,extensionAttribute1"     '167
-                        strNothing = strNothing + " ) Values ("
+                        strSql = " InSert Into TEMP_CSVDE ( "
+                        strSql = strSql + " ymd"                    '1
+                        strSql = strSql + " ,DN"                    '1
+                        strSql = strSql + " ,objectClass"           '1
+                        strSql = strSql + " ,whenCreated"           '6
+                        strSql = strSql + " ,whenChanged"           '7
+                        strSql = strSql + " ,name"                  '13
+                        strSql = strSql + " ,cn"                    '55
+                        strSql = strSql + " ,description"           '56
+                        strSql = strSql + " ,displayName"           '58
+                        strSql = strSql + " ,sAMAccountName"        '71
+                        strSql = strSql + " ,lastLogonTimestamp"    '81
+                        strSql = strSql + " ,ou"                    '84
+                        strSql = strSql + " ,info"                  '94
+                        strSql = strSql + " ,mail"                  '117
+                        strSql = strSql + " ,memberOf"              '118
+                        strSql = strSql + " ,member"                '152
+                        strSql = strSql + " ,sn"                    '153
+                        strSql = strSql + " ,title"                 '155
+                        strSql = strSql + " ,givenName"             '156
+                        strSql = strSql + " ,department"            '157
+                        strSql = strSql + " ,company"               '160
+                        strSql = strSql + " ,userPrincipalName"             '160
+                        strSql = strSql + " ,mDBOverQuotaLimit"     '166
+                        strSql = strSql + " ,extensionAttribute1"     '167
+                        strSql = strSql + " ) Values ("
                         '1
-                        strNothing = strNothing + "  '" + strToday + "'"
+                        strSql = strSql + "  '" + strToday + "'"
                         '2 1
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo00).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoDN).Trim + "'"
                         '2 1
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo01).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoObjectClass).Trim + "'"
                         '3 5
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo04).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoWhenCreated).Trim + "'"
                         '4 6
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo05).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoWhenChanged).Trim + "'"
                         '5 13
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo12).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoName).Trim + "'"
                         '6 54
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo54).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoCN).Trim + "'"
                         '7 55
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo55).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoDescription).Trim + "'"
                         '8 57
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo57).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoDisplayName).Trim + "'"
                         '9 70
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo70).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoSAMAccountName).Trim + "'"
                         '10 80
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo80).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoLastLogonTimestamp).Trim + "'"
                         '11 83
-                        strNothing = strNothing + " ,'" + strOu.Trim + "'"
+                        strSql = strSql + " ,'" + strOu.Trim + "'"
                         '12 93
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo83).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoInfo).Trim + "'"
                         '13 116
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo93).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoMail).Trim + "'"
                         '14 116
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo116).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoMemberOf).Trim + "'"
                         '15 117
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo117).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoMember).Trim + "'"
                         '16 151
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo151).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoUserParameters).Trim + "'"
                         '17 154
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo154).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoTitle).Trim + "'"
                         '18 156
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo156).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoGivenName).Trim + "'"
                         '19 157
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo157).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoDepartment).Trim + "'"
                         '20 158
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo158).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoCompany).Trim + "'"
                         '21 159
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo159).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoMDBStorageQuota).Trim + "'"
                         '22 165
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo165).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoMDBOverQuotaLimit).Trim + "'"
                         '23 166
-                        strNothing = strNothing + " ,'" + arrDiv(imfNo.iNo166).Trim + "'"
+                        strSql = strSql + " ,'" + arrDiv(infNo.iNoExtensionAttribute1).Trim + "'"
 
-                        strNothing = strNothing + " ) "
-                        strFieldSql = "TEMP_CSVDE.に格納"
-                        myCommand.CommandText = strNothing
+                        strSql = strSql + " ) "
+                        strWork = "TEMP_CSVDE.に格納"
+                        myCommand.CommandText = strSql
                         myCommand.ExecuteNonQuery()
 
                         '基本的はデータを取り込む
-                        lngLastNTime = CLng(pIn2Number(arrDiv(imfNo.iNo80).Trim))
-                        intSDate = CInt((lngLastNTime \ 864000000000))
+                        lngLastNTime = CLng(pIn2Number(arrDiv(infNo.iNoLastLogonTimestamp).Trim))
+                        intSDate = CInt(lngLastNTime \ TimeSpan.TicksPerDay)
                         datLastLogontimestamp = DateAdd(DateInterval.Day, intSDate, datBase)
 
-                        If (arrDiv(imfNo.iNo01).Trim.ToLower = "user") Then
-                            strFieldSql = "tmp_user.に格納"
-                            pRetVal = inSertTempUserinfo(arrDiv, lngLastNTime, datLastLogontimestamp, strToday, imfNo)
+                        If (arrDiv(infNo.iNoObjectClass).Trim.ToLower = "user") Then
+                            strWork = "tmp_user.に格納"
+                            pRetVal = inSertTempUserinfo(arrDiv, lngLastNTime, datLastLogontimestamp, strToday, infNo)
 
-                        ElseIf arrDiv(imfNo.iNo01).Trim.ToLower = "group" Then
-                            strFieldSql = "tmp_group.に格納"
-                            pRetVal = inSertTempGroupinfo(arrDiv, strToday, imfNo)
+                        ElseIf arrDiv(infNo.iNoObjectClass).Trim.ToLower = "group" Then
+                            strWork = "tmp_group.に格納"
+                            pRetVal = inSertTempGroupinfo(arrDiv, strToday, infNo)
 
-                        ElseIf arrDiv(imfNo.iNo01).Trim.ToLower = "computer" Then
-                            strFieldSql = "tmp_computer.に格納"
-                            pRetVal = inSertTempComputerinfo(arrDiv, lngLastNTime, datLastLogontimestamp, strToday, imfNo)
+                        ElseIf arrDiv(infNo.iNoObjectClass).Trim.ToLower = "computer" Then
+                            strWork = "tmp_computer.に格納"
+                            pRetVal = inSertTempComputerinfo(arrDiv, lngLastNTime, datLastLogontimestamp, strToday, infNo)
 
                         End If
                         If pRetVal = eRetCode.failed Then
-                            bolStartLine = True
+                            bolError = True
                             Exit While
                         End If
                         lngNTime = lngNTime + 1
@@ -293,28 +288,28 @@ Partial Public Class frmReportsCSVDE
             End If
 
 
-            If bolStartLine = True Then
-                strSql = "解析処理でエラーがありました."
-                strSql = strSql + vbCrLf + "[" + strFieldSql + "]でエラーがありました."
-                strSql = strSql + vbCrLf + "処理を中止しました."
-                MessageBox.Show(Me, strSql, _
+            If bolError = True Then
+                strMsg = "解析処理でエラーがありました."
+                strMsg = strMsg + vbCrLf + "[" + strWork + "]でエラーがありました."
+                strMsg = strMsg + vbCrLf + "処理を中止しました."
+                MessageBox.Show(Me, strMsg, _
                             "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             ElseIf mbolStop = True Then
-                strSql = "解析処理を中止しました."
-                MessageBox.Show(Me, strSql, _
+                strMsg = "解析処理を中止しました."
+                MessageBox.Show(Me, strMsg, _
                                     "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             Else
                 importCSVDEFileToFieldParser = inSertTempToMaster()
             End If
 
         Catch ex As Exception
-            strSql = "処理エラーがありました."
-            strSql = strSql + vbCrLf + " " + ex.Message
-            strSql = strSql + vbCrLf + "のエラーがありました."
-            MessageBox.Show(Me, strSql, _
+            strMsg = "処理エラーがありました."
+            strMsg = strMsg + vbCrLf + " " + ex.Message
+            strMsg = strMsg + vbCrLf + "のエラーがありました."
+            MessageBox.Show(Me, strMsg, _
                             "確認", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
-            If foo IsNot Nothing Then foo.Close()
+            If objParser IsNot Nothing Then objParser.Close()
             objProgressBar.Visible = False
             objProgressBar.Value = 0
             Cursor.Current = Cursors.Default
@@ -338,53 +333,53 @@ Partial Public Class frmReportsCSVDE
         For intCol = 0 To strDiv.Length - 1
             Select Case strDiv(intCol).ToLower
                 Case "dn" ' 00
-                    rinfNo.iNo00 = intCol : intCount = intCount + 1
+                    rinfNo.iNoDN = intCol : intCount = intCount + 1
                 Case "objectclass" ' 01 2,
-                    rinfNo.iNo01 = intCol : intCount = intCount + 1
+                    rinfNo.iNoObjectClass = intCol : intCount = intCount + 1
                 Case "whencreated" ' 04 6
-                    rinfNo.iNo04 = intCol : intCount = intCount + 1
+                    rinfNo.iNoWhenCreated = intCol : intCount = intCount + 1
                 Case "whenchanged" ' 05 7
-                    rinfNo.iNo05 = intCol : intCount = intCount + 1
+                    rinfNo.iNoWhenChanged = intCol : intCount = intCount + 1
                 Case "name" ' 12 16
-                    rinfNo.iNo12 = intCol : intCount = intCount + 1
+                    rinfNo.iNoName = intCol : intCount = intCount + 1
                 Case "cn" ' 54 71
-                    rinfNo.iNo54 = intCol : intCount = intCount + 1
+                    rinfNo.iNoCN = intCol : intCount = intCount + 1
                 Case "description" ' 55 72
-                    rinfNo.iNo55 = intCol : intCount = intCount + 1
+                    rinfNo.iNoDescription = intCol : intCount = intCount + 1
                 Case "displayname" ' 57 96
-                    rinfNo.iNo57 = intCol : intCount = intCount + 1
+                    rinfNo.iNoDisplayName = intCol : intCount = intCount + 1
                 Case "samaccountname" ' 70 106
-                    rinfNo.iNo70 = intCol : intCount = intCount + 1
+                    rinfNo.iNoSAMAccountName = intCol : intCount = intCount + 1
                 Case "lastlogontimestamp" ' 80 110
-                    rinfNo.iNo80 = intCol : intCount = intCount + 1
+                    rinfNo.iNoLastLogonTimestamp = intCol : intCount = intCount + 1
                 Case "info" ' 83 113
-                    rinfNo.iNo83 = intCol : intCount = intCount + 1
+                    rinfNo.iNoInfo = intCol : intCount = intCount + 1
                 Case "mail" ' 93 125
-                    rinfNo.iNo93 = intCol : intCount = intCount + 1
+                    rinfNo.iNoMail = intCol : intCount = intCount + 1
                 Case "memberof" ' 116 175
-                    rinfNo.iNo116 = intCol : intCount = intCount + 1
+                    rinfNo.iNoMemberOf = intCol : intCount = intCount + 1
                 Case "member" ' 117 176
-                    rinfNo.iNo117 = intCol : intCount = intCount + 1
+                    rinfNo.iNoMember = intCol : intCount = intCount + 1
                 Case "userparameters" ' 151 231
-                    rinfNo.iNo151 = intCol : intCount = intCount + 1
+                    rinfNo.iNoUserParameters = intCol : intCount = intCount + 1
                 Case "msnpallowdialin" ' 152
-                    rinfNo.iNo152 = intCol : intCount = intCount + 1
+                    rinfNo.iNoMsNPAllowDialin = intCol : intCount = intCount + 1
                 Case "title" ' 154 253
-                    rinfNo.iNo154 = intCol : intCount = intCount + 1
+                    rinfNo.iNoTitle = intCol : intCount = intCount + 1
                 Case "usercertificate" ' 155 254
-                    rinfNo.iNo155 = intCol : intCount = intCount + 1
+                    rinfNo.iNoUserCertificate = intCol : intCount = intCount + 1
                 Case "givenname" ' 156 256
-                    rinfNo.iNo156 = intCol : intCount = intCount + 1
+                    rinfNo.iNoGivenName = intCol : intCount = intCount + 1
                 Case "department" ' 157 295
-                    rinfNo.iNo157 = intCol : intCount = intCount + 1
+                    rinfNo.iNoDepartment = intCol : intCount = intCount + 1
                 Case "company" ' 158 296
-                    rinfNo.iNo158 = intCol : intCount = intCount + 1
+                    rinfNo.iNoCompany = intCol : intCount = intCount + 1
                 Case "mdbstoragequota" ' 159
-                    rinfNo.iNo159 = intCol : intCount = intCount + 1
+                    rinfNo.iNoMDBStorageQuota = intCol : intCount = intCount + 1
                 Case "mdboverquotalimit"   ' 165 363
-                    rinfNo.iNo165 = intCol : intCount = intCount + 1
+                    rinfNo.iNoMDBOverQuotaLimit = intCol : intCount = intCount + 1
                 Case "extensionattribute1"   ' 166 363
-                    rinfNo.iNo166 = intCol : intCount = intCount + 1
+                    rinfNo.iNoExtensionAttribute1 = intCol : intCount = intCount + 1
             End Select
         Next
         If intCount = 24 Then
@@ -401,7 +396,6 @@ Partial Public Class frmReportsCSVDE
 
         Dim strSql As String = ""
         Dim myCommand As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand
-        Dim mydr As System.Data.OleDb.OleDbDataReader = Nothing
         Dim strErrMsg As String = ""    'エラーメッセージ
 
         Try
@@ -477,7 +471,6 @@ Partial Public Class frmReportsCSVDE
 
         Dim strSql As String = ""
         Dim myCommand As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand
-        Dim mydr As System.Data.OleDb.OleDbDataReader = Nothing
         Dim strErrMsg As String = ""    'エラーメッセージ
 
         Dim arrDiv2 As String() = Nothing
@@ -486,7 +479,7 @@ Partial Public Class frmReportsCSVDE
 
         Try
             myCommand.Connection = pDBConn
-            arrDiv2 = strDiv(infNo.iNo00).Split(New Char() {","c}) ' 00
+            arrDiv2 = strDiv(infNo.iNoDN).Split(New Char() {","c}) ' 00
             For intLoop = 0 To arrDiv2.Length - 1
                 If arrDiv2(intLoop).IndexOf("OU=") = 0 Then
                     If strOU.Length = 0 Then
@@ -507,8 +500,8 @@ Partial Public Class frmReportsCSVDE
             strSql = strSql + " ,OU"
             strSql = strSql + " ) Values ("
             strSql = strSql + "  '" + strymd + "'"
-            strSql = strSql + " ,'" + strDiv(infNo.iNo54).Trim + "'"
-            strSql = strSql + " ,'" + strDiv(infNo.iNo80).Trim + "'"
+            strSql = strSql + " ,'" + strDiv(infNo.iNoCN).Trim + "'"
+            strSql = strSql + " ,'" + strDiv(infNo.iNoLastLogonTimestamp).Trim + "'"
             If lngNTtime = 0 Then
                 strSql = strSql + " , null "
             Else
@@ -540,52 +533,48 @@ Partial Public Class frmReportsCSVDE
 
         Dim strSql As String = ""
         Dim myCommand As System.Data.OleDb.OleDbCommand = New System.Data.OleDb.OleDbCommand
-        Dim mydr As System.Data.OleDb.OleDbDataReader = Nothing
         Dim strErrMsg As String = ""    'エラーメッセージ
 
-        Dim strDepartment As String = ""
+        Dim strOU As String = ""
         Dim arrDiv As String() = Nothing
         Dim arrDiv2 As String() = Nothing
         Dim arrDiv4 As String() = Nothing
-        Dim strUserDN As String = strDiv(infNo.iNo157).Trim
+        Dim strDepartment As String = strDiv(infNo.iNoDepartment).Trim
         Dim strDomain As String = ""
-        Dim intNoGp As Integer = -1
         Dim intFor As Integer = 0
 
-        If strDiv(infNo.iNo70).Trim.Length = 0 Then
+        If strDiv(infNo.iNoSAMAccountName).Trim.Length = 0 Then
             inSertTempUserinfo = basComm.eRetCode.ok
         Else
             Try
                 myCommand.Connection = pDBConn
-                strDepartment = ""
-                intNoGp = -1
+                strOU = ""
                 ReDim arrDiv(0)
                 arrDiv(0) = ""
-                arrDiv2 = strUserDN.Split(New Char() {":"c})    '区切り
+                arrDiv2 = strDepartment.Split(New Char() {":"c})    '区切り
                 If arrDiv2.Length = 2 Then
                     strDomain = arrDiv2(0)
                 Else
                     strDomain = "-"
                 End If
-                arrDiv2 = strDiv(infNo.iNo00).Split(New Char() {","c}) ' 00
+                arrDiv2 = strDiv(infNo.iNoDN).Split(New Char() {","c}) ' 00
                 For intFor = 0 To arrDiv2.Length - 1
                     If arrDiv2(intFor).IndexOf("OU=") = 0 Then
-                        If strDepartment.Length = 0 Then
+                        If strOU.Length = 0 Then
                             If arrDiv2(intFor).Length = 0 Then
-                                strDepartment = "<設定なし>"
+                                strOU = "<設定なし>"
                             Else
-                                strDepartment = arrDiv2(intFor).Replace("OU=", "")
+                                strOU = arrDiv2(intFor).Replace("OU=", "")
                             End If
                         End If
                     End If
                 Next
 
-                If strDiv(infNo.iNo116).Trim.Length = 0 Then
+                If strDiv(infNo.iNoMemberOf).Trim.Length = 0 Then
                     ReDim arrDiv(0)
                     arrDiv(0) = "なし"
-                    intNoGp = 0
                 Else
-                    arrDiv2 = strDiv(infNo.iNo116).Split(New Char() {","c}) ' 00
+                    arrDiv2 = strDiv(infNo.iNoMemberOf).Split(New Char() {","c}) ' 00
                     For intFor = 0 To arrDiv2.Length - 1
                         If arrDiv2(intFor).IndexOf("CN=") = 0 Then
                             pAddArrange2Moji(arrDiv2(intFor).Replace("CN=", ""), arrDiv)
@@ -610,7 +599,7 @@ Partial Public Class frmReportsCSVDE
                         strSql = strSql + " ,groupName"
                         strSql = strSql + " ) Values ("
                         strSql = strSql + "  '" + strYmd + "'"
-                        strSql = strSql + " ,'" + strDiv(infNo.iNo70).Trim + "'"
+                        strSql = strSql + " ,'" + strDiv(infNo.iNoSAMAccountName).Trim + "'"
                         strSql = strSql + " ,'" + arrDiv(intFor) + "'"
                         strSql = strSql + " ) "
 
@@ -619,7 +608,7 @@ Partial Public Class frmReportsCSVDE
                     End If
                 Next
 
-                Dim strName As String = strDiv(infNo.iNo57).Trim
+                Dim strName As String = strDiv(infNo.iNoDisplayName).Trim
 
                 strName = strName.Replace(" ", "")
                 strName = strName.Replace("　", "")
@@ -641,23 +630,23 @@ Partial Public Class frmReportsCSVDE
                 strSql = strSql + " ,displayNamesp "
                 strSql = strSql + " ) Values ("
                 strSql = strSql + "  '" + strYmd + "'"                   '1
-                strSql = strSql + " ,'" + strDiv(infNo.iNo70).Trim + "'" '2
-                strSql = strSql + " ,'" + strDiv(infNo.iNo57).Trim + "'" '3
-                strSql = strSql + " ,'" + strDiv(infNo.iNo80).Trim + "'" '4
+                strSql = strSql + " ,'" + strDiv(infNo.iNoSAMAccountName).Trim + "'" '2
+                strSql = strSql + " ,'" + strDiv(infNo.iNoDisplayName).Trim + "'" '3
+                strSql = strSql + " ,'" + strDiv(infNo.iNoLastLogonTimestamp).Trim + "'" '4
                 If lngNTtime = 0 Then
                     strSql = strSql + " , null "
                 Else
                     strSql = strSql + " ,'" + Format(datLastLogOn, "yyyy/MM/dd") + "'"
                 End If
-                strSql = strSql + " ,'" + strDiv(infNo.iNo93).Trim + "'"
-                strSql = strSql + " ,'" + strDiv(infNo.iNo116).Trim + "'"
-                strSql = strSql + " ,'" + strDiv(infNo.iNo54).Trim + "'"
-                strSql = strSql + " ,'" + strDiv(infNo.iNo154).Trim + "'"
-                strSql = strSql + " ,'" + strUserDN + "'"
-                strSql = strSql + " ,'" + strDiv(infNo.iNo158).Trim + "'"
-                strSql = strSql + " ,'" + strDomain + "'"
-                strSql = strSql + " ,'" + strDiv(infNo.iNo166).Trim + "'"
+                strSql = strSql + " ,'" + strDiv(infNo.iNoMail).Trim + "'"
+                strSql = strSql + " ,'" + strDiv(infNo.iNoMemberOf).Trim + "'"
+                strSql = strSql + " ,'" + strDiv(infNo.iNoCN).Trim + "'"
+                strSql = strSql + " ,'" + strDiv(infNo.iNoTitle).Trim + "'"
                 strSql = strSql + " ,'" + strDepartment + "'"
+                strSql = strSql + " ,'" + strDiv(infNo.iNoCompany).Trim + "'"
+                strSql = strSql + " ,'" + strDomain + "'"
+                strSql = strSql + " ,'" + strDiv(infNo.iNoExtensionAttribute1).Trim + "'"
+                strSql = strSql + " ,'" + strOU + "'"
                 strSql = strSql + " ,'" + strName + "'"
                 strSql = strSql + " ) "
 

@@ -16,7 +16,7 @@ Partial Public Class frmReportsCSVDE
     Private Const mMSG_最新前回 = "最新と前回"
 
     ''' <summary>
-    ''' Adds one group row to tmp_group under strYmd. A blank group name in iNo70 skips the row and
+    ''' Adds one group row to tmp_group under strYmd. A blank sAMAccountName skips the row and
     ''' still returns ok. Any other value is trimmed before it is stored. An error is shown to the
     ''' user and returns failed.
     ''' </summary>
@@ -32,7 +32,7 @@ Partial Public Class frmReportsCSVDE
         Dim strMsg As String = ""
 
         'データの存在チェック
-        If strDiv(infNo.iNo70).Trim.Length = 0 Then
+        If strDiv(infNo.iNoSAMAccountName).Trim.Length = 0 Then
 
             ' A blank group name is not an error; the row is just not stored.
             inSertTempGroupinfo = eRetCode.ok
@@ -60,10 +60,10 @@ Partial Public Class frmReportsCSVDE
                 ' OleDb binds ? placeholders by position and ignores the parameter names. These
                 ' AddWithValue calls must stay in the same order as the column list above.
                 objCmd.Parameters.AddWithValue("@ymd", strYmd)
-                objCmd.Parameters.AddWithValue("@groupName", strDiv(infNo.iNo70).Trim)
-                objCmd.Parameters.AddWithValue("@comment1", strDiv(infNo.iNo55).Trim)
-                objCmd.Parameters.AddWithValue("@comment2", strDiv(infNo.iNo83).Trim)
-                objCmd.Parameters.AddWithValue("@member", strDiv(infNo.iNo117).Trim)
+                objCmd.Parameters.AddWithValue("@groupName", strDiv(infNo.iNoSAMAccountName).Trim)
+                objCmd.Parameters.AddWithValue("@comment1", strDiv(infNo.iNoDescription).Trim)
+                objCmd.Parameters.AddWithValue("@comment2", strDiv(infNo.iNoInfo).Trim)
+                objCmd.Parameters.AddWithValue("@member", strDiv(infNo.iNoMember).Trim)
                 objCmd.ExecuteNonQuery()
 
                 inSertTempGroupinfo = eRetCode.ok
