@@ -59,11 +59,9 @@ Module basReportsCSVDE
         pChkTableField = eRetCode.failed
         Dim objConn As New ADODB.Connection
         Dim objCat As New ADOX.Catalog
-        Dim objTable As New ADOX.Table
         Dim strMsg As String = ""
         Dim strMDBFile As String = ""
         Dim strConn As String = ""
-        Dim lngCnt As Integer = 0
 
         strMDBFile = pGetMDBFileFull()
         strConn = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & strMDBFile & ";"
@@ -92,7 +90,6 @@ Module basReportsCSVDE
         Dim strMsg As String = ""
         Dim infField() As minfTableColumns = Nothing
         Dim lngCnt As Integer = 0
-        Dim lngCnt2 As Integer = 0
         Dim lngUbound As Integer = 0
         ' Starting at -1 makes this end at the found count minus one, which compares directly with
         ' lngUbound. With six expected (ubound 5) and four present it ends at 3, so 5 > 3 and two
@@ -103,7 +100,6 @@ Module basReportsCSVDE
 
         lngUbound = UBound(infField)
         Try
-            objTable = New ADOX.Table
             objTable = objCat.Tables("m_user")
             For Each objColumn In objTable.Columns
                 For lngCnt = 0 To lngUbound

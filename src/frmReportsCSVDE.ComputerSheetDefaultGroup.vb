@@ -25,7 +25,7 @@ Partial Public Class frmReportsCSVDE
 
         Dim lngWorkCount As Long = 0
         Dim fltSelectionColumnWidth As Single
-        Dim bolZenkaku As Boolean = False
+        Dim bolDraw As Boolean = False
         Dim i As Integer = 0
         Dim lngDayNum As Integer = pIn2Number(txtDelNum.Text)
         Dim dtmNow As DateTime = Now()
@@ -80,7 +80,7 @@ Partial Public Class frmReportsCSVDE
                 While objRd.Read
                     lngIN += 1
                     objProgressBar.Value = lngIN
-                    bolZenkaku = False
+                    bolDraw = False
                     ' The header row is written once, from the first record's field names. lngIN
                     ' then advances so data starts on row 2 and lngIN stays equal to the sheet
                     ' row.
@@ -102,7 +102,7 @@ Partial Public Class frmReportsCSVDE
                     If pIn2String(objRd("削除日")).Length > 0 Then
                         '削除日がある場合・・最終ログオン日がなければ削除日を設定する.
 
-                        bolZenkaku = True
+                        bolDraw = True
                         If pIn2String(objRd("最終ログオン日")).Length = 0 Then
                             ' This overwrites the last column (strColMax) with a yyyy/MM/dd date:
                             ' the last logon date if there is one, otherwise the deletion date.
@@ -114,17 +114,17 @@ Partial Public Class frmReportsCSVDE
                         ' A row with no deletion date and no last logon date is highlighted as
                         ' never logged on.
                         If pIn2String(objRd("最終ログオン日")).Length = 0 Then
-                            bolZenkaku = True
+                            bolDraw = True
                         ElseIf IsDate(pIn2String(objRd("最終ログオン日"))) Then
                             intLogonDiff = DateDiff(DateInterval.Day, CDate(pIn2String(objRd("最終ログオン日"), , "yyyy/MM/dd")), dtmNow)
                             ' This is a strict comparison. With 31 days, a logon 32 days ago is
                             ' highlighted and one 31 days ago is not.
                             If intLogonDiff > lngDayNum Then
-                                bolZenkaku = True
+                                bolDraw = True
                             End If
                         End If
                     End If
-                    If bolZenkaku Then
+                    If bolDraw Then
                         objSh.Range("A" & lngIN.ToString & ":" & strColMax & lngIN.ToString).Select()
                         pDrawBackColorLiteGray(objExl)
                     End If
@@ -213,7 +213,6 @@ Partial Public Class frmReportsCSVDE
         Dim strFileName As String = mFILE_DEFAULT_GROUP
         Dim strPath As String = pGetPath2Exe()
         Dim sw As System.IO.StreamWriter
-        Dim strMessage As String = ""
         Dim WorkString As String = ""
 
         Try

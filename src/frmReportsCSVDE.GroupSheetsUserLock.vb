@@ -1,5 +1,3 @@
-Imports MM = galveNo.basReportsCSVDE
-Imports GE = galveNo.basDirectory
 Imports EX = galveNo.basExcel
 Imports XL = Microsoft.Office.Interop.Excel
 
@@ -513,7 +511,7 @@ Partial Public Class frmReportsCSVDE
                 If mbolStop Then Exit For
                 objProgressBar.Value += 1
                 lblMessageStatus.Text = "[" & strAccount & "]を処理中です..."
-                If GE.pGetNetUser(strAccount, strOutput) = eRetCode.ok Then
+                If basDirectory.pGetNetUser(strAccount, strOutput) = eRetCode.ok Then
                     ReDim strValue(strColumns.Length - 1)
                     For Each strLine As String In strOutput.Split({vbCrLf, vbLf}, StringSplitOptions.None)
                         ' 項目名は最初の二つ以上続く空白の前

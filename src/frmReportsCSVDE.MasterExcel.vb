@@ -4,7 +4,6 @@ Imports galveNo.basComm
 Imports galveNo.basCommForm
 Imports galveNo.basExcel
 Imports galveNo.basFile
-Imports galveNo.frmReportsCSVDE
 
 Partial Public Class frmReportsCSVDE
     Inherits System.Windows.Forms.Form
@@ -25,7 +24,6 @@ Partial Public Class frmReportsCSVDE
         inSertTempGroupinfo = eRetCode.failed
 
         Dim objCmd As New System.Data.OleDb.OleDbCommand
-        Dim objReader As System.Data.OleDb.OleDbDataReader = Nothing
         Dim strSql As String = ""
 
         Const cst_thisMethod As String = "inSertTempGroupinfo."
@@ -94,13 +92,11 @@ Partial Public Class frmReportsCSVDE
         inSertTempToMaster = eRetCode.failed
 
         Dim objCmd As New System.Data.OleDb.OleDbCommand
-        Dim objReader As System.Data.OleDb.OleDbDataReader = Nothing
         Dim strSql As String = ""
 
         Const cst_thisMethod As String = "inSertTempGroupinfo."
         Dim strMsg As String = ""
         Dim strWork As String = ""
-        Dim strDateYMD As String = Format(Now, "yyyyMMdd")
 
         ' Each statement runs on its own. An error stops at that step with the earlier steps
         ' already applied, and strWork names the failing step in the message.
@@ -483,8 +479,7 @@ Partial Public Class frmReportsCSVDE
         Dim strPathToBook As String = TxtFileExcel.Text
         Dim strMsg As String = ""
 
-        Dim bolSaveAs As Boolean = False
-        Dim mrdResult As MsgBoxResult = MsgBoxResult.No
+        Dim mrdResult As DialogResult = DialogResult.No
 
         Dim dtStart As Date = Now()
 
@@ -712,7 +707,7 @@ Partial Public Class frmReportsCSVDE
 
 
             'Excelを開く
-            If mrdResult = MsgBoxResult.Yes Then
+            If mrdResult = DialogResult.Yes Then
                 pOpenExploer(strPathToBook)
             End If
 

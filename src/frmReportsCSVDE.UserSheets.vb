@@ -35,16 +35,12 @@ Partial Public Class frmReportsCSVDE
         Dim lngMaxRow As Long = 0                                       ' 最大行数
         Dim sngColumnWidth As Single = 0                                ' 列幅
         Dim lngGray As Integer = 0                                      ' 灰色
-        Dim strTitle() As String = Nothing                              ' タイトル
-        Dim strLine() As String = Nothing                               ' 行データ
         Dim strStatus As String = ""                                    ' 状態
         Dim strBuf As String = ""                                       ' バッファ
         ' Marker placed inside column aliases. Header cells swap it for a real line break. Rows
         ' are still looked up by the alias with the marker, so aliases and lookups must match
         ' exactly.
         Dim strCRLF As String = "CRLF"                                  ' 改行文字
-        Dim strWork As String = ""                                      ' ワーク
-        Dim bolDraw As Boolean = False                                  ' 描画フラグ
         Dim objNow As DateTime = Now                                    ' 現在日時
         ' A blank box and "0" both end up as 0 here, and both fall back to mDAY_NUM.
         Dim lngBaseDAY As Integer = pIn2Number(txtDelNum.Text)          ' 基準日数

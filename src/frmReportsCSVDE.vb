@@ -27,7 +27,7 @@ Partial Public Class frmReportsCSVDE
     Private mbolStop As Boolean = False
     Private mbolEvents As Boolean = False
 
-    Private mOrientation As Integer = 1
+    Private mOrientation As Integer = basExcel.xlPortrait
 
     Private components As System.ComponentModel.IContainer
 
@@ -91,7 +91,6 @@ Partial Public Class frmReportsCSVDE
         '******************************************************************
         lblMessageStatus.Text = ""
         Me.ShowInTaskbar = True
-        lblMessageStatus.Text = ""
         objProgressBar.Visible = False
         CmdStop.Visible = False
         '**********************************************************
@@ -144,7 +143,6 @@ Partial Public Class frmReportsCSVDE
         Dim L_MSG As String = ""
         '********************************************************************
         If mbolShown = False Then
-            mbolShown = True
             mbolShown = True
             Call basCommForm.pShowMessageLabel(Me, lblMessage, True, "準備中です...")
             ' L_MSG receives the reason for a failure and is shown to the user as it stands.
@@ -206,13 +204,11 @@ Partial Public Class frmReportsCSVDE
         End If
 
         Dim L_STR As String
-        Dim L_Ans As MsgBoxResult = MsgBoxResult.No
+        Dim L_Ans As DialogResult = DialogResult.No
         L_STR = "解析が終了しました." & vbCrLf & _
                 "Excel出力しますか"
-        ' MessageBox.Show returns a DialogResult; comparing it with MsgBoxResult.No works because
-        ' both enums give No the same value.
         L_Ans = MessageBox.Show(Me, L_STR, "確認", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
-        If L_Ans = MsgBoxResult.No Then
+        If L_Ans = DialogResult.No Then
         Else
             ' CmdExcel_Click runs all of its own checks, so answering Yes still needs an output
             ' file name, at least one report and a nonzero count.
@@ -280,9 +276,7 @@ Partial Public Class frmReportsCSVDE
         TxtFolderPut.Focus()
     End Sub
     Private Sub CmdOpenMDB_Click(sender As Object, e As EventArgs) Handles CmdOpenMDB.Click
-        Dim L_STR As String
-        L_STR = basReportsCSVDE.pGetMDBFileFull
-        Call basFile.pOpenExploer(L_STR)
+        Call basFile.pOpenExploer(basReportsCSVDE.pGetMDBFileFull)
         Me.TxtFile.Focus()
     End Sub
     Private Sub CmdOpenFolderPut_Click(sender As Object, e As EventArgs) Handles CmdOpenFolderPut.Click
